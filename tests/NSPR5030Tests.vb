@@ -85,10 +85,10 @@ Public Class NSPR5030Tests
         Assert.Equal(11 + 6, Dat(1).Length)
         Assert.StartsWith("""2"",""1"",""佐藤"",", Dat(1)(11))
 
-        Run("1,2026,12,1,2026,12,2,,20")
-        Assert.Equal({"2026年12月1日_全パルパー", "2026年12月2日_全パルパー"}, PageNames())
+        Run("1,2026,12,1,2026,12,2,,10")
+        Assert.Equal({"2026年12月1日_全パルパー"}, PageNames())
         Assert.Equal(11 + 6, Dat(1).Length)
-        Assert.StartsWith("""2"",""1"",""佐藤"",", Dat(1)(11))
+        Assert.StartsWith("""1"",""1"",""山田"",", Dat(1)(11))
     End Sub
 
     <Fact>
