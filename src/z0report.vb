@@ -133,11 +133,11 @@ Public Class z0report
         End Try
     End Function
 
-    ' Closes the command file and runs the engine with the mode and its path, waiting for it.
+    ' Closes the report's files and runs the engine with the mode and the command file's path,
+    ' waiting for it.
     Private Function lrunEngine(ByRef pInfo As z0repInfo, ByVal pMode As String) As Boolean
         Try
-            pInfo.objCmd.Close()
-            pInfo.objCmd = Nothing
+            termReport(pInfo)
             Using lEngine As Process = Process.Start(New ProcessStartInfo(ConfigurationManager.AppSettings("ReportEngine"), pMode & " """ & pInfo.strCmdPath & """") With {.UseShellExecute = False})
                 lEngine.WaitForExit()
             End Using
