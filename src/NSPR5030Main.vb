@@ -1198,6 +1198,8 @@ lselectRecords3_err:
 
             ' 印刷処理
             If lprintReport(udtRptInf) = False Then
+                ' A step that failed skipped the release at its end, so the report's files are closed here.
+                lrptTerm(udtRptInf)
             End If
 
         End If
