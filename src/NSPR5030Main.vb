@@ -95,10 +95,10 @@ Module NSPR5030Main
         Public strmonthto As String 'パラメータ(処理年月TO月)
         Public strdayto As String 'パラメータ(処理年月TO日)
         ''' <summary>
-        ''' Held as String. Empty gives the 全パルパー header label, and lGetData sends 1 in its place.
+        ''' Empty gives the 全パルパー header label, and lGetData sends 1 in its place.
         ''' </summary>
-        Public lngcdpulper As String 'パラメータ(パルパーコード)
-        Public lngcdgrade As String 'パラメータ(銘柄コード)
+        Public strcdpulper As String 'パラメータ(パルパーコード)
+        Public strcdgrade As String 'パラメータ(銘柄コード)
 
 		Public Sub Initialize()
 			udtRpt = New z0repInfo
@@ -178,8 +178,8 @@ Module NSPR5030Main
         Else
             rPudtInf.strdayto = rPudtInf.strParams(6)
         End If
-        rPudtInf.lngcdpulper = rPudtInf.strParams(7)
-        rPudtInf.lngcdgrade = rPudtInf.strParams(8)
+        rPudtInf.strcdpulper = rPudtInf.strParams(7)
+        rPudtInf.strcdgrade = rPudtInf.strParams(8)
         linit = True
         Exit Function
 linit_err:
@@ -226,8 +226,8 @@ lterm_err:
         lstrSql = MclsStr.addParam(lstrSql, rPudtInf.stryearto) 'パラメータの追加(処理年月年TO)
         lstrSql = MclsStr.addParam(lstrSql, rPudtInf.strmonthto) 'パラメータの追加(処理年月月TO)
         lstrSql = MclsStr.addParam(lstrSql, rPudtInf.strdayto) 'パラメータの追加(処理年月日TO)
-        lstrSql = MclsStr.addParam(lstrSql, rPudtInf.lngcdpulper) 'パラメータの追加(パルパーコード)
-        lstrSql = MclsStr.addParam(lstrSql, rPudtInf.lngcdgrade) 'パラメータの追加(銘柄コード)
+        lstrSql = MclsStr.addParam(lstrSql, rPudtInf.strcdpulper) 'パラメータの追加(パルパーコード)
+        lstrSql = MclsStr.addParam(lstrSql, rPudtInf.strcdgrade) 'パラメータの追加(銘柄コード)
 
         ' DateSerial converts the text parts implicitly. Non-numeric text raises an error that the
         ' handler below catches, and out-of-range parts roll over, so month 13 becomes month 1 of
@@ -342,10 +342,10 @@ lselectRecords5_err:
         Dim larray(10) As String
 
         Dim lstrwk As String
-        If rPudtInf.lngcdpulper = "" Then
+        If rPudtInf.strcdpulper = "" Then
             lstrwk = "(全パルパー)"
         Else
-            lstrwk = "(No" & rPudtInf.lngcdpulper & "パルパー)"
+            lstrwk = "(No" & rPudtInf.strcdpulper & "パルパー)"
         End If
 
         ' Fixed template cells: row 1 column 9 takes the pulper label, and row 3 columns 2, 5 and
@@ -838,7 +838,7 @@ TREK_END:
         lStrParam = MclsStr.addParam(CStr(CDate(MclsDb.getStringValue(MclsRs5, "DT_SHIPSLIP")))) 'パラメータの追加(出荷日)
 
 
-        lStrParam = MclsStr.addParam(lStrParam, rPudtInf.lngcdpulper) 'パラメータの追加(パルパーコード)
+        lStrParam = MclsStr.addParam(lStrParam, rPudtInf.strcdpulper) 'パラメータの追加(パルパーコード)
 
         '早番
         lStrParam = MclsStr.addParam(lStrParam, CStr(CDate(MclsDb.getStringValue(MclsRs5, "DT_SHIPSLIP") & " 07:00:00")))
@@ -856,7 +856,7 @@ TREK_END:
         lStrParam = MclsStr.addParam(lStrParam, CStr(CDate(DateAdd(DateInterval.Day, 1, CDate(MclsDb.getStringValue(MclsRs5, "DT_SHIPSLIP"))) & " 06:59:59")))
 
 
-        lStrParam = MclsStr.addParam(lStrParam, rPudtInf.lngcdgrade) 'パラメータの追加(銘柄コード)
+        lStrParam = MclsStr.addParam(lStrParam, rPudtInf.strcdgrade) 'パラメータの追加(銘柄コード)
 
 
         lStrParam = MclsStr.addParam(lStrParam, MclsDb.getLongValue(MclsRs5, "DTS_YEAR")) 'パラメータの追加(年)
@@ -870,10 +870,10 @@ TREK_END:
         lStrParam = MclsStr.addParam(lStrParam, CStr(DateAdd(DateInterval.Day, 1, CDate(MclsDb.getStringValue(MclsRs5, "DT_SHIPSLIP")))))
 
         ' With no pulper code given, 1 is passed instead.
-        If rPudtInf.lngcdpulper = "" Then
+        If rPudtInf.strcdpulper = "" Then
             lStrParam = MclsStr.addParam(lStrParam, 1)
         Else
-            lStrParam = MclsStr.addParam(lStrParam, rPudtInf.lngcdpulper)
+            lStrParam = MclsStr.addParam(lStrParam, rPudtInf.strcdpulper)
         End If
 
         '問合せ実行
@@ -907,8 +907,8 @@ lselectRecords2_err:
 
         'Condition building
         lstrSql = MclsStr.addParam(MclsDb.getStringValue(MclsRs, "DT_SHIPSLIP"))
-        lstrSql = MclsStr.addParam(lstrSql, rPudtInf.lngcdpulper)
-        lstrSql = MclsStr.addParam(lstrSql, rPudtInf.lngcdgrade)
+        lstrSql = MclsStr.addParam(lstrSql, rPudtInf.strcdpulper)
+        lstrSql = MclsStr.addParam(lstrSql, rPudtInf.strcdgrade)
         '問合せ実行
         If MclsDb.openResultsetFile(MclsRs3, MC_PID, "lselectRecords3", lstrSql) = False Then
             lsetError(MclsDb.getLastError, "lselectRecords3")
@@ -963,7 +963,7 @@ lselectRecords3_err:
 
         '必要なパラメータをセット
 
-        Select Case (rPudtInf.lngcdpulper)
+        Select Case (rPudtInf.strcdpulper)
             Case 1
                 lstrpulper = "パルパー1"
             Case 2
