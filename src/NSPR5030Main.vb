@@ -207,7 +207,7 @@ lterm_err:
     '
     Private Function lselectRecords5(ByRef rPudtInf As LU_RPTINFO) As Boolean
 
-        Dim lstrSql As String
+        Dim lstrParam As String
 
         Dim lstrStartDate As String
 
@@ -218,28 +218,28 @@ lterm_err:
 
         ' Parameter order must match the query: print mode, an empty value, the from and to year,
         ' month and day, pulper, grade, then the two built dates.
-        lstrSql = MclsStr.addParam(rPudtInf.strPrintMode, lstrStartDate)
+        lstrParam = MclsStr.addParam(rPudtInf.strPrintMode, lstrStartDate)
 
-        lstrSql = MclsStr.addParam(lstrSql, rPudtInf.stryearfr) 'パラメータの追加(処理年月年From)
-        lstrSql = MclsStr.addParam(lstrSql, rPudtInf.strmonthfr) 'パラメータの追加(処理年月月From)
-        lstrSql = MclsStr.addParam(lstrSql, rPudtInf.strdayfr) 'パラメータの追加(処理年月日From)
-        lstrSql = MclsStr.addParam(lstrSql, rPudtInf.stryearto) 'パラメータの追加(処理年月年TO)
-        lstrSql = MclsStr.addParam(lstrSql, rPudtInf.strmonthto) 'パラメータの追加(処理年月月TO)
-        lstrSql = MclsStr.addParam(lstrSql, rPudtInf.strdayto) 'パラメータの追加(処理年月日TO)
-        lstrSql = MclsStr.addParam(lstrSql, rPudtInf.strcdpulper) 'パラメータの追加(パルパーコード)
-        lstrSql = MclsStr.addParam(lstrSql, rPudtInf.strcdgrade) 'パラメータの追加(銘柄コード)
+        lstrParam = MclsStr.addParam(lstrParam, rPudtInf.stryearfr) 'パラメータの追加(処理年月年From)
+        lstrParam = MclsStr.addParam(lstrParam, rPudtInf.strmonthfr) 'パラメータの追加(処理年月月From)
+        lstrParam = MclsStr.addParam(lstrParam, rPudtInf.strdayfr) 'パラメータの追加(処理年月日From)
+        lstrParam = MclsStr.addParam(lstrParam, rPudtInf.stryearto) 'パラメータの追加(処理年月年TO)
+        lstrParam = MclsStr.addParam(lstrParam, rPudtInf.strmonthto) 'パラメータの追加(処理年月月TO)
+        lstrParam = MclsStr.addParam(lstrParam, rPudtInf.strdayto) 'パラメータの追加(処理年月日TO)
+        lstrParam = MclsStr.addParam(lstrParam, rPudtInf.strcdpulper) 'パラメータの追加(パルパーコード)
+        lstrParam = MclsStr.addParam(lstrParam, rPudtInf.strcdgrade) 'パラメータの追加(銘柄コード)
 
         ' DateSerial converts the text parts implicitly. Non-numeric text raises an error that the
         ' handler below catches, and out-of-range parts roll over, so month 13 becomes month 1 of
         ' the next year.
-        lstrSql = MclsStr.addParam(lstrSql, DateSerial(rPudtInf.stryearfr, rPudtInf.strmonthfr, rPudtInf.strdayfr))
+        lstrParam = MclsStr.addParam(lstrParam, DateSerial(rPudtInf.stryearfr, rPudtInf.strmonthfr, rPudtInf.strdayfr))
 
-        lstrSql = MclsStr.addParam(lstrSql, DateSerial(rPudtInf.stryearto, rPudtInf.strmonthto, rPudtInf.strdayto))
+        lstrParam = MclsStr.addParam(lstrParam, DateSerial(rPudtInf.stryearto, rPudtInf.strmonthto, rPudtInf.strdayto))
 
 
         '問合せ実行
         'Execute the query
-        If MclsDb.openResultsetFile(MclsRs5, MC_PID, "lselectRecords5", lstrSql) = False Then
+        If MclsDb.openResultsetFile(MclsRs5, MC_PID, "lselectRecords5", lstrParam) = False Then
 
             lsetError(MclsDb.getLastError, "lselectRecords5")
             Exit Function
@@ -901,16 +901,16 @@ lselectRecords2_err:
     'データの取得処理
     '
     Private Function lGetData2(ByRef rPudtInf As LU_RPTINFO) As Boolean
-        Dim lstrSql As String
+        Dim lstrParam As String
 
         On Error GoTo lselectRecords3_err
 
         'Condition building
-        lstrSql = MclsStr.addParam(MclsDb.getStringValue(MclsRs, "DT_SHIPSLIP"))
-        lstrSql = MclsStr.addParam(lstrSql, rPudtInf.strcdpulper)
-        lstrSql = MclsStr.addParam(lstrSql, rPudtInf.strcdgrade)
+        lstrParam = MclsStr.addParam(MclsDb.getStringValue(MclsRs, "DT_SHIPSLIP"))
+        lstrParam = MclsStr.addParam(lstrParam, rPudtInf.strcdpulper)
+        lstrParam = MclsStr.addParam(lstrParam, rPudtInf.strcdgrade)
         '問合せ実行
-        If MclsDb.openResultsetFile(MclsRs3, MC_PID, "lselectRecords3", lstrSql) = False Then
+        If MclsDb.openResultsetFile(MclsRs3, MC_PID, "lselectRecords3", lstrParam) = False Then
             lsetError(MclsDb.getLastError, "lselectRecords3")
             Exit Function
         End If
