@@ -537,18 +537,18 @@ lselectRecords5_err:
 
         Dim lintCount_all As Integer '繰り返しカウント用変数
 
-        Dim lintSupCode As Integer '仕入コード  ★印字制御用の仕入コード(行)
-        Dim lintlot As Integer ' ★印字制御用のロット番号（行）
+        Dim lintPulper As Integer 'パルパーコード  ★印字制御用のパルパーコード(行)
+        Dim lintLot As Integer ' ★印字制御用のロット番号（行）
 
-        Dim lintSiireCode As Integer ''保持用仕入コード　★印字制御用(行)
-        Dim lintLotNo As Integer ''保持用ロット番号　★印字制御用(行)
+        Dim lintPulperBuf As Integer ''保持用パルパーコード　★印字制御用(行)
+        Dim lintLotBuf As Integer ''保持用ロット番号　★印字制御用(行)
 
         Dim lintSum_wg As Integer '合計量目
         Dim lintSum_gk As Integer '合計金額目
         Dim ldblsum_UnitPrice As Double '単価合計結果出力用
         Dim lintLowProfit_wg As Integer
         Dim lintLowProfit_gk As Integer
-        Dim lintcdsupplier As Integer
+        Dim lintFormatSent As Integer
 
         Dim lstrComment1 As String ''印字用できごろ①
         Dim lstrComment2 As String ''印字用できごろ②
@@ -559,27 +559,27 @@ lselectRecords5_err:
         Do While MclsDb.isEOF(MclsRs3) = False
 
 
-            ' Every eighth block, the header and detail formatting is sent again. lintcdsupplier
+            ' Every eighth block, the header and detail formatting is sent again. lintFormatSent
             ' limits this to one call per block and is cleared when the block ends. lprintReport
             ' also raises lngRecCnt once per shipment-date record, so both counts feed this test.
             If rPudtInf.lngRecCnt Mod 8 = 0 And rPudtInf.lngRecCnt <> 0 Then
-                If lintcdsupplier <> 1 Then
+                If lintFormatSent <> 1 Then
                     If MclsRpt.putCmdFormatNormal(rPudtInf.udtRpt, rPudtInf.lngHedStartRow, rPudtInf.lngHedEndRow, rPudtInf.lngMeiStartRow + 11, rPudtInf.lngMeiEndRow) = False Then
                         Exit Function
                     End If
-                    lintcdsupplier = 1
+                    lintFormatSent = 1
                 End If
 
             End If
 
             ' Both fields are read into Integer variables. Under Option Strict Off a non-numeric
             ' value throws here, and this function has no error handler.
-            lintSupCode = MclsDb.getStringValue(MclsRs3, "CD_PULPER")
-            lintlot = MclsDb.getStringValue(MclsRs3, "NO_BATCH")
-            If lintSupCode <> lintSiireCode Or lintlot <> lintLotNo Then
+            lintPulper = MclsDb.getStringValue(MclsRs3, "CD_PULPER")
+            lintLot = MclsDb.getStringValue(MclsRs3, "NO_BATCH")
+            If lintPulper <> lintPulperBuf Or lintLot <> lintLotBuf Then
 
 
-                If lintSiireCode <> 0 Or lintLotNo <> 0 Then
+                If lintPulperBuf <> 0 Or lintLotBuf <> 0 Then
                     ' Leaves the loop without moveNext, so the first record of the new pulper or
                     ' batch stays current and opens the next block after the GoTo. Zero in both
                     ' held values means no block has started yet, so this test relies on pulper
@@ -685,8 +685,8 @@ TREK_END:
             lstrComment1 = MclsDb.getStringValue(MclsRs3, "COMMENT1")
             lstrComment2 = MclsDb.getStringValue(MclsRs3, "COMMENT2")
 
-            lintSiireCode = lintSupCode
-            lintLotNo = lintlot
+            lintPulperBuf = lintPulper
+            lintLotBuf = lintLot
             lintCount = lintCount + 1
 
 
@@ -804,10 +804,10 @@ TREK_END:
 		rPudtInf.lngRecCntPerPage = rPudtInf.lngRecCntPerPage + 6
 
 		lintCount = 0
-        lintcdsupplier = 0
+        lintFormatSent = 0
 
 		' While records remain, jump back into the loop at TREK_END so that every pulper and batch
-		' of this date gets its own six-line block. lintCount and lintcdsupplier were cleared
+		' of this date gets its own six-line block. lintCount and lintFormatSent were cleared
 		' above for that block.
 		If MclsDb.isEOF(MclsRs3) = False Then
 			GoTo TREK_END
