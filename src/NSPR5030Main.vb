@@ -526,14 +526,14 @@ lselectRecords5_err:
 
         Dim larray(5) As String
 
-        Dim lstringgottubi As String
+        Dim lstrArari As String '粗利
 
         Dim ldblKijyungaku As Double ''さすうみ規準額
         Dim lintYenGaku As Integer ''さすうみ円額
 
         Dim lintCount As Integer
 
-        Dim lintCntHide2 As Integer
+        Dim lintCntBlank As Integer
 
         Dim lintCount_all As Integer '繰り返しカウント用変数
 
@@ -545,7 +545,7 @@ lselectRecords5_err:
 
         Dim lintSum_wg As Integer '合計量目
         Dim lintSum_gk As Integer '合計金額目
-        Dim ldblsum_UnitPrice As Double '単価合計結果出力用
+        Dim ldblUnitPriceProduct As Double '製品単価
         Dim lintLowProfit_wg As Integer
         Dim lintLowProfit_gk As Integer
         Dim lintFormatSent As Integer
@@ -671,7 +671,7 @@ TREK_END:
 
             ' Only the last record of the block survives here. The value is the product price
             ' after formatting to one decimal, so 45.26 becomes 45.3.
-            ldblsum_UnitPrice = (VB6.Format(MclsDb.getDoubleValue(MclsRs3, "UNIT_PRICE_PRODUCT"), "#0.0"))
+            ldblUnitPriceProduct = (VB6.Format(MclsDb.getDoubleValue(MclsRs3, "UNIT_PRICE_PRODUCT"), "#0.0"))
 
             If MclsDb.getLongValue(MclsRs3, "FLG_LOWPLICE") = 1 Then
                 lintLowProfit_wg = lintLowProfit_wg + MclsDb.getLongValue(MclsRs3, "WEIGHT_WP")
@@ -697,12 +697,12 @@ TREK_END:
             '★処理件数終了まで
         Loop
         'システムを落とさない為の苦肉の策
-        lintCntHide2 = 10 - lintCount
+        lintCntBlank = 10 - lintCount
 
         ' Pads every line of the block to ten supplier columns, so 3 suppliers get 7 empty cells.
         ' With more than ten suppliers the range is empty and nothing is added.
-        If lintCntHide2 <> 0 Then
-            For lintCount_all = 1 To lintCntHide2
+        If lintCntBlank <> 0 Then
+            For lintCount_all = 1 To lintCntBlank
 
                 MclsStr.addCsv(larray(0), MclsStr.getCsvString(DBNull.Value))
                 MclsStr.addCsv(larray(1), MclsStr.getCsvString(DBNull.Value))
@@ -756,29 +756,29 @@ TREK_END:
 
         If lintSum_wg = 0 Then
 
-            lstringgottubi = VB6.Format(System.Math.Round(ldblsum_UnitPrice, 1), "0.0")
+            lstrArari = VB6.Format(System.Math.Round(ldblUnitPriceProduct, 1), "0.0")
         Else
 
             ' Margin per unit is the product price minus the average purchase price. For example,
             ' 50.0 - 30000 / 1000 gives 20.0. With no weight, the product price itself is shown.
-            lstringgottubi = VB6.Format(System.Math.Round(ldblsum_UnitPrice - lintSum_gk / lintSum_wg, 1), "0.0")
+            lstrArari = VB6.Format(System.Math.Round(ldblUnitPriceProduct - lintSum_gk / lintSum_wg, 1), "0.0")
         End If
 
 
         ' The "0.0" text is converted back to a number here, so 20.0 times 1000 gives 20000. With
         ' zero weight the amount is 0.
-        lintYenGaku = lstringgottubi * lintSum_wg
+        lintYenGaku = lstrArari * lintSum_wg
 
         '規準単価(金額)の出力
 
-        If MclsRpt.putCmdSetValue(rPudtInf.udtRpt, rPudtInf.lngMeiStartRow + rPudtInf.lngRecCntPerPage + 11 + 3, 9, lstringgottubi) = False Then
+        If MclsRpt.putCmdSetValue(rPudtInf.udtRpt, rPudtInf.lngMeiStartRow + rPudtInf.lngRecCntPerPage + 11 + 3, 9, lstrArari) = False Then
             Exit Function
         End If
 
 
-        lstringgottubi = lintYenGaku
+        lstrArari = lintYenGaku
 
-        If MclsRpt.putCmdSetValue(rPudtInf.udtRpt, rPudtInf.lngMeiStartRow + rPudtInf.lngRecCntPerPage + 11 + 3 + 2, 9, lstringgottubi) = False Then
+        If MclsRpt.putCmdSetValue(rPudtInf.udtRpt, rPudtInf.lngMeiStartRow + rPudtInf.lngRecCntPerPage + 11 + 3 + 2, 9, lstrArari) = False Then
             Exit Function
         End If
 
