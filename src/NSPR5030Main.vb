@@ -591,7 +591,7 @@ lselectRecords5_err:
 ' Re-entry point for the GoTo near the end of this function. Each later batch starts here with the
 ' record that ended the previous block, so the batch totals are reset and all six lines are
 ' rebuilt before that record is added.
-TREK_END:
+BLOCK_START:
 
                 lintLowProfit_wg = 0
                 lintLowProfit_gk = 0
@@ -806,11 +806,11 @@ TREK_END:
 		lintCount = 0
         lintFormatSent = 0
 
-		' While records remain, jump back into the loop at TREK_END so that every pulper and batch
+		' While records remain, jump back into the loop at BLOCK_START so that every pulper and batch
 		' of this date gets its own six-line block. lintCount and lintFormatSent were cleared
 		' above for that block.
 		If MclsDb.isEOF(MclsRs3) = False Then
-			GoTo TREK_END
+			GoTo BLOCK_START
 		End If
 
         lrptDatNormal = True
@@ -826,7 +826,7 @@ TREK_END:
         Dim lStrParam As String
 
 
-        On Error GoTo lselectRecords2_err
+        On Error GoTo lGetData_err
 
 
         'Condition building
@@ -891,7 +891,7 @@ TREK_END:
 
         lGetData = True
         Exit Function
-lselectRecords2_err:
+lGetData_err:
         ldispErrorMessage(Err, "lselectRecords2")
 
     End Function
@@ -903,7 +903,7 @@ lselectRecords2_err:
     Private Function lGetData2(ByRef rPudtInf As LU_RPTINFO) As Boolean
         Dim lstrParam As String
 
-        On Error GoTo lselectRecords3_err
+        On Error GoTo lGetData2_err
 
         'Condition building
         lstrParam = MclsStr.addParam(MclsDb.getStringValue(MclsRs, "DT_SHIPSLIP"))
@@ -916,7 +916,7 @@ lselectRecords2_err:
         End If
         lGetData2 = True
         Exit Function
-lselectRecords3_err:
+lGetData2_err:
         ldispErrorMessage(Err, "lselectRecords3")
 
     End Function
