@@ -372,19 +372,19 @@ lselectRecords5_err:
         ' Staff names come from MclsRs4, and prices, quantities and amounts come from MclsRs.
         ' lGetData opens both, so it must run before this.
         larray(0) = MclsStr.getCsvString("早　番")
-        MclsStr.addCsv(larray(0), MclsStr.getCsvString((MclsDb.getStringValue(MclsRs4, "HAYABAN"))))
+        MclsStr.addCsv(larray(0), MclsStr.getCsvString(MclsDb.getStringValue(MclsRs4, "HAYABAN")))
         MclsStr.addCsv(larray(0), MclsStr.getCsvString(DBNull.Value))
         MclsStr.addCsv(larray(0), MclsStr.getCsvString(DBNull.Value))
         MclsStr.addCsv(larray(0), MclsStr.getCsvString("運賃込単価"))
-        MclsStr.addCsv(larray(0), MclsStr.getCsvNumber((VB6.Format(MclsDb.getDoubleValue(MclsRs, "NTANKA"), "#0.0"))))
-        MclsStr.addCsv(larray(0), MclsStr.getCsvNumber((VB6.Format(MclsDb.getDoubleValue(MclsRs, "LTANKA"), "0.0"))))
-        MclsStr.addCsv(larray(0), MclsStr.getCsvNumber((VB6.Format(MclsDb.getDoubleValue(MclsRs, "AGTANKA"), "0.0"))))
-        MclsStr.addCsv(larray(0), MclsStr.getCsvNumber((VB6.Format(MclsDb.getDoubleValue(MclsRs, "BGTANKA"), "0.0"))))
-        MclsStr.addCsv(larray(0), MclsStr.getCsvNumber((VB6.Format(MclsDb.getDoubleValue(MclsRs, "CGTANKA"), "0.0"))))
-        MclsStr.addCsv(larray(0), MclsStr.getCsvNumber((VB6.Format(MclsDb.getDoubleValue(MclsRs, "GETUTANKA"), "0.0"))))
+        MclsStr.addCsv(larray(0), MclsStr.getCsvNumber(VB6.Format(MclsDb.getDoubleValue(MclsRs, "NTANKA"), "#0.0")))
+        MclsStr.addCsv(larray(0), MclsStr.getCsvNumber(VB6.Format(MclsDb.getDoubleValue(MclsRs, "LTANKA"), "0.0")))
+        MclsStr.addCsv(larray(0), MclsStr.getCsvNumber(VB6.Format(MclsDb.getDoubleValue(MclsRs, "AGTANKA"), "0.0")))
+        MclsStr.addCsv(larray(0), MclsStr.getCsvNumber(VB6.Format(MclsDb.getDoubleValue(MclsRs, "BGTANKA"), "0.0")))
+        MclsStr.addCsv(larray(0), MclsStr.getCsvNumber(VB6.Format(MclsDb.getDoubleValue(MclsRs, "CGTANKA"), "0.0")))
+        MclsStr.addCsv(larray(0), MclsStr.getCsvNumber(VB6.Format(MclsDb.getDoubleValue(MclsRs, "GETUTANKA"), "0.0")))
 
         larray(1) = MclsStr.getCsvString("遅　番")
-        MclsStr.addCsv(larray(1), MclsStr.getCsvString((MclsDb.getStringValue(MclsRs4, "OSOBAN"))))
+        MclsStr.addCsv(larray(1), MclsStr.getCsvString(MclsDb.getStringValue(MclsRs4, "OSOBAN")))
         MclsStr.addCsv(larray(1), MclsStr.getCsvString(DBNull.Value))
         MclsStr.addCsv(larray(1), MclsStr.getCsvString(DBNull.Value))
         MclsStr.addCsv(larray(1), MclsStr.getCsvString("数　　　量"))
@@ -397,7 +397,7 @@ lselectRecords5_err:
 
 
         larray(2) = MclsStr.getCsvString("深夜番")
-        MclsStr.addCsv(larray(2), MclsStr.getCsvString((MclsDb.getStringValue(MclsRs4, "SINYABAN"))))
+        MclsStr.addCsv(larray(2), MclsStr.getCsvString(MclsDb.getStringValue(MclsRs4, "SINYABAN")))
         MclsStr.addCsv(larray(2), MclsStr.getCsvString(DBNull.Value))
         MclsStr.addCsv(larray(2), MclsStr.getCsvString(DBNull.Value))
         MclsStr.addCsv(larray(2), MclsStr.getCsvString("金　　　額"))
@@ -631,8 +631,8 @@ BLOCK_START:
                 MclsStr.addCsv(larray(0), MclsStr.getCsvString(MclsDb.getStringValue(MclsRs3, "NAME_CUSTOMER")))
                 MclsStr.addCsv(larray(1), MclsStr.getCsvString(MclsDb.getStringValue(MclsRs3, "NAME_DERIVERY")))
                 MclsStr.addCsv(larray(2), MclsStr.getCsvString(MclsDb.getStringValue(MclsRs3, "NAME_PRODUCT")))
-                MclsStr.addCsv(larray(3), MclsStr.getCsvNumber((VB6.Format(MclsDb.getDoubleValue(MclsRs3, "UNIT_PRICE_PRODUCT"), "#0.0"))))
-                MclsStr.addCsv(larray(4), MclsStr.getCsvNumber((MclsDb.getStringValue(MclsRs3, "SEIHINGREAD"))))
+                MclsStr.addCsv(larray(3), MclsStr.getCsvNumber(VB6.Format(MclsDb.getDoubleValue(MclsRs3, "UNIT_PRICE_PRODUCT"), "#0.0")))
+                MclsStr.addCsv(larray(4), MclsStr.getCsvNumber(MclsDb.getStringValue(MclsRs3, "SEIHINGREAD")))
                 MclsStr.addCsv(larray(5), MclsStr.getCsvString(DBNull.Value))
 
 
@@ -662,7 +662,7 @@ BLOCK_START:
             MclsStr.addCsv(larray(0), MclsStr.getCsvString(MclsDb.getStringValue(MclsRs3, "NAME_SUPPLIER")))
             MclsStr.addCsv(larray(1), MclsStr.getCsvString(MclsDb.getStringValue(MclsRs3, "NAME_SHIPMENT")))
             MclsStr.addCsv(larray(2), MclsStr.getCsvString(MclsDb.getStringValue(MclsRs3, "NAME_GRADE")))
-            MclsStr.addCsv(larray(3), MclsStr.getCsvNumber((VB6.Format(MclsDb.getDoubleValue(MclsRs3, "UNIT_PRICE_WP"), "#0.0"))))
+            MclsStr.addCsv(larray(3), MclsStr.getCsvNumber(VB6.Format(MclsDb.getDoubleValue(MclsRs3, "UNIT_PRICE_WP"), "#0.0")))
             MclsStr.addCsv(larray(4), MclsStr.getCsvNumber(MclsDb.getLongValue(MclsRs3, "WEIGHT_WP")))
             MclsStr.addCsv(larray(5), MclsStr.getCsvNumber(MclsDb.getLongValue(MclsRs3, "MONEY_WP")))
 
@@ -671,7 +671,7 @@ BLOCK_START:
 
             ' Only the last record of the block survives here. The value is the product price
             ' after formatting to one decimal, so 45.26 becomes 45.3.
-            ldblUnitPriceProduct = (VB6.Format(MclsDb.getDoubleValue(MclsRs3, "UNIT_PRICE_PRODUCT"), "#0.0"))
+            ldblUnitPriceProduct = VB6.Format(MclsDb.getDoubleValue(MclsRs3, "UNIT_PRICE_PRODUCT"), "#0.0")
 
             If MclsDb.getLongValue(MclsRs3, "FLG_LOWPLICE") = 1 Then
                 lintLowProfit_wg = lintLowProfit_wg + MclsDb.getLongValue(MclsRs3, "WEIGHT_WP")
@@ -963,7 +963,7 @@ lGetData2_err:
 
         '必要なパラメータをセット
 
-        Select Case (rPudtInf.strcdpulper)
+        Select Case rPudtInf.strcdpulper
             Case 1
                 lstrpulper = "パルパー1"
             Case 2
