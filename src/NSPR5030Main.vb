@@ -964,9 +964,9 @@ lGetData2_err:
         '必要なパラメータをセット
 
         Select Case rPudtInf.strcdpulper
-            Case 1
+            Case "1"
                 lstrpulper = "パルパー1"
-            Case 2
+            Case "2"
                 lstrpulper = "パルパー2"
             Case Else
                 lstrpulper = "全パルパー"
