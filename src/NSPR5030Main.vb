@@ -209,16 +209,13 @@ lterm_err:
 
         Dim lstrParam As String
 
-        Dim lstrStartDate As String
-
         'Condition building
         On Error GoTo lselectRecords5_err
-        lstrStartDate = ""
 
 
         ' Parameter order must match the query: print mode, an empty value, the from and to year,
         ' month and day, pulper, grade, then the two built dates.
-        lstrParam = MclsStr.addParam(rPudtInf.strPrintMode, lstrStartDate)
+        lstrParam = MclsStr.addParam(rPudtInf.strPrintMode, "")
 
         lstrParam = MclsStr.addParam(lstrParam, rPudtInf.stryearfr) 'パラメータの追加(処理年月年From)
         lstrParam = MclsStr.addParam(lstrParam, rPudtInf.strmonthfr) 'パラメータの追加(処理年月月From)
@@ -261,18 +258,13 @@ lselectRecords5_err:
     '
     Private Function lrptInit(ByRef rPudtInf As LU_RPTINFO) As Boolean
 
-        Dim lstrParam As String
-
         '帳票制御情報の初期化
         If MclsRpt.initReport(rPudtInf.udtRpt, MC_PID) = False Then
             Exit Function
         End If
 
         '必要なパラメータを設定
-
-        lstrParam = "blank"
-
-        If MclsRpt.getDefString(rPudtInf.udtRpt, "define", lstrParam, rPudtInf.strPage) = False Then
+        If MclsRpt.getDefString(rPudtInf.udtRpt, "define", "blank", rPudtInf.strPage) = False Then
             Exit Function
         End If
 
@@ -1055,7 +1047,6 @@ lGetData2_err:
         Dim lstrKeyBuf2 As String   'ブレークキー保持エリア
         Dim lstrKey As String       'ブレークキー
         Dim lstrKey2 As String      'ブレークキー
-        Dim lstrPrintMode As String 'プレビューか印刷処理かの判定エリア
 
         'データ検索
         If lselectRecords5(rPudtInf) = False Then
@@ -1145,10 +1136,8 @@ lGetData2_err:
             End If
 
             ''印刷モードの判定
-            lstrPrintMode = rPudtInf.strPrintMode
-
             ' "0" prints and "1" previews. Any other mode does neither but still ends as success.
-            Select Case lstrPrintMode
+            Select Case rPudtInf.strPrintMode
 
                 Case "0"
                     '直接印刷の場合の処理
